@@ -1,0 +1,144 @@
+Imports System.Data.Common
+Imports Microsoft.Win32
+Imports System.Data.SqlClient
+Imports System.IO
+Partial Public Class Form1
+    Inherits System.Windows.Forms.Form
+
+#Region "Hikvision"
+
+    ''' <summary>
+    ''' Writes the HR connection settings under HKLM\Software\Tiger\HR, then creates the change-log
+    ''' table and the PNT_Person trigger in that database. CreateSubKey throws without write access
+    ''' to HKLM.
+    ''' </summary>
+    Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button5.Click
+        Dim RegKey As Microsoft.Win32.RegistryKey
+        RegKey = Registry.LocalMachine.CreateSubKey("Software\Tiger\HR")
+        Dim ConStr, serverName, dbName, uID, pwd As String
+
+
+        serverName = Trim(txtServerNameHR.Text)
+        dbName = Trim(txtDBNameHR.Text)
+        uID = Trim(txtUserNameHR.Text)
+        pwd = Trim(txtPWDHR.Text)
+        ' Only a non-empty password is encrypted and prefixed with "#". An empty password is
+        ' stored as an empty string.
+        If pwd.Length > 0 Then
+            Dim my As New MyCrypt
+            pwd = my.Encrypt(pwd)
+            pwd = "#" & pwd
+        End If
+
+        RegKey.SetValue("TypeDatabase", "1")
+        RegKey.SetValue("ServerName", serverName)
+        RegKey.SetValue("DatabaseName", dbName)
+        RegKey.SetValue("UserID", uID)
+        RegKey.SetValue("Password2", pwd)
+
+
+        ' The connection is built from the plain text in the box, not from the encrypted registry
+        ' value.
+        ConStr = "server=" & serverName & ";database=" & dbName & ";uid=" & uID & ";pwd=" & Trim(txtPWDHR.Text)
+        Dim objConnection As New SqlConnection(ConStr)
+        Dim objCommand As DbCommand
+        objCommand = objConnection.CreateCommand
+
+        ' The registry values are already written here, so if the connection fails to open they
+        ' stay saved.
+        If objConnection.State = ConnectionState.Closed Then objConnection.Open()
+        ' Errors are swallowed, so a rerun against an existing table fails at CREATE and the two
+        ' default constraints are not added again.
+        Try
+            objCommand.CommandText = "CREATE TABLE [PNT_PersonForTigerWeb]([PID] [numeric](18, 0) IDENTITY(1,1) NOT NULL,[personid] [numeric](18, 0) NULL,[PersonCode] [nvarchar](50) NULL,[PersonCardID] [nvarchar](50) NULL,[FnameT] [nvarchar](250) NULL,[LnameT] [nvarchar](250) NULL,[FnameE] [nvarchar](250) NULL,[LnameE] [nvarchar](250) NULL,[Cmb1ID] [numeric](18, 0) NULL,[Cmb2ID] [numeric](18, 0) NULL,[PositionID] [numeric](18, 0) NULL,[CompanyID] [numeric](18, 0) NULL,[Action_] [nvarchar](50) NULL,[isUpdate] [bit] NULL,[CommitDate] [datetime] NULL,CONSTRAINT [PK_PNT_PersonForTigerWeb] PRIMARY KEY CLUSTERED ([PID] ASC) ON [PRIMARY] ) ON [PRIMARY]"
+            objCommand.ExecuteNonQuery()
+            objCommand.CommandText = "ALTER TABLE [PNT_PersonForTigerWeb] ADD CONSTRAINT [DF_PNT_PersonForTigerWeb_isUpdate] DEFAULT ((0)) FOR [isUpdate]"
+            objCommand.ExecuteNonQuery()
+            objCommand.CommandText = "ALTER TABLE [PNT_PersonForTigerWeb] ADD CONSTRAINT [DF_PNT_PersonForTigerWeb_CommitDate] DEFAULT (getdate()) FOR [CommitDate]"
+            objCommand.ExecuteNonQuery()
+        Catch ex As Exception
+
+        End Try
+
+        ' This is a separate Try so the trigger is still attempted when the table already exists.
+        ' If the trigger already exists, it is kept unchanged.
+        Try
+            ' A resignstatus change logs a 'delete' row. A change to the listed fields logs an
+            ' 'update' row only when the person's company has ChkSendPersonToFingerScan=1.
+            objCommand.CommandText = "CREATE trigger [Person_TriggerForTigerweb] on [PNT_Person] after UPDATE " & _
+            "as " & _
+            "declare @PersonID numeric,@PersonCode varchar(50),@PersonCardID varchar(50),@FnameT varchar(100)," & _
+            "@LnameT varchar(100),@FnameE varchar(100),@LnameE varchar(100),@Cmb1ID numeric,@Cmb2ID numeric,@PositionID numeric,@CompanyID numeric," & _
+            "@user varchar(20), @activity varchar(20); SET NOCOUNT ON; " & _
+            "IF UPDATE(resignstatus) BEGIN SELECT @PersonID = PersonID,@PersonCardID=PersonCardID from deleted i; " & _
+            "INSERT into PNT_PersonForTigerWeb(personid,PersonCardID,Action_) " & _
+            "values (@PersonID,@PersonCardID,'delete'); END " & _
+            "IF UPDATE(PersonCode) or UPDATE(PersonCardID) or Update(FnameT) or UPDATE(LnameT) or UPDATE(FnameE) or UPDATE(LnameE) or UPDATE(Cmb1ID) or UPDATE(Cmb2ID) or UPDATE(PositionID) " & _
+            "BEGIN SELECT @PersonID = PersonID ,@PersonCode = PersonCode ,@PersonCardID = PersonCardID,@FnameT = FnameT,@LnameT = LnameT," & _
+            "@FnameE = FnameE,@LnameE = LnameE,@Cmb1ID = Cmb1ID,@Cmb2ID = Cmb2ID,@PositionID = PositionID,@CompanyID = CompanyID from inserted i where exists (SELECT * from COM_Company b where ChkSendPersonToFingerScan=1 and i.CompanyID = b.ID_Company); " & _
+            "if NOT @PersonID is null BEGIN INSERT into PNT_PersonForTigerWeb(personid,PersonCode,PersonCardID,FnameT,LnameT,FnameE,LnameE,Cmb1ID,Cmb2ID,PositionID,CompanyID,Action_) " & _
+            "values (@PersonID,@PersonCode,@PersonCardID,@FnameT,@LnameT,@FnameE,@LnameE,@Cmb1ID,@Cmb2ID,@PositionID,@CompanyID,'update'); " & _
+            "END END"
+
+            objCommand.ExecuteNonQuery()
+        Catch ex As Exception
+
+        End Try
+        objConnection.Close()
+
+        MessageBox.Show("บันทึกการติดตั้งค่า เรียบร้อย", "ข้อความ", MessageBoxButtons.OK, MessageBoxIcon.Information)
+
+    End Sub
+
+
+
+
+
+#End Region
+    Private Sub Button9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button9.Click
+        Dim ds As New DataSet
+        Dim mydata As New Mydata(adoConn, "")
+        sqlStr = "select PersonID,PersonCardID from ZFP_Person"
+        Try
+            ' The first time through, the table does not exist yet, so Clear throws and the error
+            ' is ignored.
+            ds.Tables.Item("ZFP_Person").Clear()
+        Catch ex As Exception
+
+        End Try
+        mydata.GetDataset(ds, sqlStr, "ZFP_Person", False)
+
+        Dim cmd As New connExecute(0)
+
+        Dim datetimeNow As String
+        For Each itm As DataRow In ds.Tables("ZFP_Person").Rows
+            Dim strFile As String
+            ' Appending "" turns a DBNull card ID into an empty string, which gives "<path>\.jpg".
+            strFile = txt_Path_server.Text & "\" & itm("PersonCardID") & "" & ".jpg"
+            If System.IO.File.Exists(strFile) = True Then
+                Dim myinfo As New DirectoryInfo(strFile)
+                Dim createtime As Date = myinfo.CreationTime
+                ' Uses a 24-hour format, so a file created at 1:05 pm is stored as 13:05:00.
+                datetimeNow = createtime.ToString("yyyy-MM-dd HH:mm:ss", cien)
+                Try
+                    ' Quotes are doubled, and Val turns a non-numeric PersonID into 0.
+                    cmd.sqlStr = "update ZFP_Person set BioPhotoPath='/pers/biophoto/" & Replace(itm("PersonCardID") & "", "'", "''") & ".jpg',CommitTimeBioPhoto='" & datetimeNow & "' where personid=" & Val(itm("PersonID") & "") & ""
+                    cmd.cmdConnection()
+                    cmd.ExecuteNonQuery()
+                Catch ex As Exception
+                End Try
+            Else
+                Try
+                    ' Only the path is cleared. CommitTimeBioPhoto keeps its previous value.
+                    cmd.sqlStr = "update ZFP_Person set BioPhotoPath='' where personid=" & Val(itm("PersonID") & "") & ""
+                    cmd.cmdConnection()
+                    cmd.ExecuteNonQuery()
+                Catch exx As Exception
+                End Try
+            End If
+
+        Next
+        cmd.Close()
+        MessageBox.Show("เช็ครูปภาพในพาท สำเร็จ", "ข้อความ", MessageBoxButtons.OK, MessageBoxIcon.Information)
+    End Sub
+End Class
