@@ -153,6 +153,8 @@ Partial Public Class Form1
     Dim ckFormLoad As Integer
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' ckDB_CheckedChanged leaves the tabs alone while the load sets the box.
+        ckFormLoad = 1
         ' The HR tab is hidden from the start and shown again only when Ck_TigerDB is on.
         TabControl1.TabPages.RemoveAt(1)
         ' Failure to create the photo folders is ignored so the form still loads.
