@@ -1,7 +1,6 @@
 Imports Microsoft.Win32
 
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
+<Collection("Form1")>
 Public Class AttendanceTabTests
     Private Const Saved As String = "ข้อความ: บันทึกการติดตั้งค่า เรียบร้อย"
 

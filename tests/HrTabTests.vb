@@ -1,5 +1,6 @@
 Imports Microsoft.Win32
 
+<Collection("Form1")>
 Public Class HrTabTests
     Private Shared Sub SaveHrRegistry(ByVal storedPassword As String)
         Dim key As RegistryKey = Registry.LocalMachine.CreateSubKey("Software\Tiger\HR")

@@ -14,6 +14,7 @@ Public Module StandIn
     Public ReadOnly Server As String
     Public ReadOnly OldServer As String
     Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "tiger-tests-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly processes As New List(Of Process)
     Private prepared As Boolean
 
     Sub New()
@@ -31,7 +32,7 @@ Public Module StandIn
         Dim process As Process = Process.Start(New ProcessStartInfo("mono", String.Format(
             """{0}"" --port {1} --data ""{2}"" --user {3} --password {4} --database Attend --database Setup --database HR --version {5}",
             exe, port, Path.Combine(folder, "data-" & port), User, Password, version)) With {.UseShellExecute = False})
-        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() process.Kill()
+        processes.Add(process)
         For attempt As Integer = 1 To 100
             Try
                 Using client As New TcpClient("127.0.0.1", port)
@@ -43,6 +44,13 @@ Public Module StandIn
         Next
         Return "127.0.0.1," & port
     End Function
+
+    Public Sub [Stop]()
+        For Each process As Process In processes
+            process.Kill()
+        Next
+        Directory.Delete(folder, True)
+    End Sub
 
     Public Function Connection(ByVal database As String, Optional ByVal server As String = Nothing) As String
         Return "server=" & If(server, StandIn.Server) & ";database=" & database & ";uid=" & User & ";pwd=" & Password
@@ -110,3 +118,17 @@ Public Module StandIn
         End Get
     End Property
 End Module
+
+''' <summary>The tests that share the stand-in, one after another; it stops after the last.</summary>
+<CollectionDefinition("Form1")>
+Public Class Form1Collection
+    Implements ICollectionFixture(Of StandInLifetime)
+End Class
+
+Public Class StandInLifetime
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        StandIn.Stop()
+    End Sub
+End Class

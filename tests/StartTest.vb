@@ -1,3 +1,4 @@
+<Collection("Form1")>
 Public Class StartTest
     <Fact>
     Public Sub OpensOnTheAttendanceTabWithTheHrTabHeldBack()
