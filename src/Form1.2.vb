@@ -1753,8 +1753,9 @@ Partial Public Class Form1
         zoconn.Close()
         zoconn = Nothing
 
-        createReturn()
+        ' ZFM_ReturnValuesBio comes first: createReturn's V_CommandToManchinePlus reads it.
         CreateReturnBio()
+        createReturn()
 
         '28/9/65
         '-- update  tiger database

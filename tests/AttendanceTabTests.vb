@@ -28,6 +28,9 @@ Public Class AttendanceTabTests
             Sub(s)
                 StandIn.ClearRegistry()
                 StandIn.SaveAttendance(s, "Setup", "/srv/photo")
+                For Each view As String In {"V_CommandToManchine", "V_RealTimeMonitor", "V_CommandToManchinePlus"}
+                    Assert.Equal(0L, Convert.ToInt64(StandIn.Scalar("Setup", "select count(*) from " & view)))
+                Next
                 Dim before As Object() = RowCounts()
                 StandIn.SaveAttendance(s, "Setup", "/srv/photo2")
                 Assert.Equal(before, RowCounts())
@@ -41,9 +44,6 @@ Public Class AttendanceTabTests
         Assert.Equal(StandIn.Password, New ConnectionDBTigerHikvision.MyCrypt().Decrypt(stored.Substring(1), "CHANGE_ME_DECRYPT_KEY"))
         Assert.Equal("/srv/photo2", StandIn.Scalar("Setup", "select Path_server from ZFM_ConfigServer where ID=1"))
         Assert.Equal("24:00", StandIn.Scalar("Setup", "select monday_end1 from ZFM_TimeZone where TimeZoneID=1"))
-        For Each view As String In {"V_CommandToManchine", "V_RealTimeMonitor", "V_CommandToManchinePlus"}
-            Assert.Equal(0L, Convert.ToInt64(StandIn.Scalar("Setup", "select count(*) from " & view)))
-        Next
     End Sub
 
     Private Shared Function RowCounts() As Object()
