@@ -32,6 +32,7 @@ Public Class AttendanceTabTests
                     Assert.Equal(0L, Convert.ToInt64(StandIn.Scalar("Setup", "select count(*) from " & view)))
                 Next
                 Dim before As Object() = RowCounts()
+                StandIn.Execute("Setup", "update ZFM_TimeZone set monday_end1='12:00',holidaytype3_end1='23:00' where TimeZoneID=1")
                 StandIn.SaveAttendance(s, "Setup", "/srv/photo2")
                 Assert.Equal(before, RowCounts())
             End Sub)
@@ -44,6 +45,7 @@ Public Class AttendanceTabTests
         Assert.Equal(StandIn.Password, New ConnectionDBTigerHikvision.MyCrypt().Decrypt(stored.Substring(1), "CHANGE_ME_DECRYPT_KEY"))
         Assert.Equal("/srv/photo2", StandIn.Scalar("Setup", "select Path_server from ZFM_ConfigServer where ID=1"))
         Assert.Equal("24:00", StandIn.Scalar("Setup", "select monday_end1 from ZFM_TimeZone where TimeZoneID=1"))
+        Assert.Equal("00:00", StandIn.Scalar("Setup", "select holidaytype3_end1 from ZFM_TimeZone where TimeZoneID=1"))
     End Sub
 
     Private Shared Function RowCounts() As Object()

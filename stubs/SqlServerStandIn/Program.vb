@@ -4,21 +4,18 @@
 ' the T-SQL is translated lightly and really run on SQLite (one file per database).
 '
 ' Usage: SqlServerStandIn --port N --data DIR --user U --password P --database NAME
-'        [--database NAME2 ...] [--version 10.50.1600.1] [--trace]
+'        [--database NAME2 ...] [--version 10.50.1600.1]
 
 Public Module Program
     Public ServerName As String = "SQLSTANDIN"
     Public Version As String = "10.50.1600.1"
     Public User As String = "sa", Password As String = "", DataDir As String = "."
     Public ReadOnly Databases As New List(Of String)
-    ''' <summary>With --trace, each SQLite statement is printed.</summary>
-    Public Trace As Boolean
 
     Public Function Main(args As String()) As Integer
         Dim port = 1433
         Dim i = 0
         While i < args.Length
-            If args(i) = "--trace" Then Trace = True : i += 1 : Continue While
             Dim v = If(i + 1 < args.Length, args(i + 1), "")
             i += 2
             Select Case args(i - 2).ToLowerInvariant()
@@ -62,14 +59,13 @@ Public Module Program
                 If m Is Nothing Then Exit Do
                 Dim w As New TdsWriter()
                 Try
-                    If (m.Status And &H18) <> 0 AndAlso m.Type <> 6 Then sess.Reset((m.Status And &H10) <> 0)
+                    ' The pool's reset flag in m.Status needs nothing: a session keeps no state between requests.
                     Select Case m.Type
                         Case 1
                             Dim skip = BitConverter.ToInt32(m.Data, 0)
                             sess.RunBatch(Encoding.Unicode.GetString(m.Data, skip, m.Data.Length - skip), Nothing, False, w)
                         Case 3 : Rpc(m.Data, sess, w)
                         Case 6 : w.Done(&HFD, &H20, 0, 0)
-                        Case 14 : sess.TransactionRequest(m.Data, w)
                         Case Else : Throw New SqlError(50000, "TDS packet type " & m.Type & " is not supported by the SQL Server stand-in.")
                     End Select
                 Catch ex As Exception
@@ -203,58 +199,20 @@ Public Class WireReader
         Return ms.ToArray()
     End Function
 
-    Private Shared Function Le(b As Byte(), Optional from As Integer = 0, Optional n As Integer = -1) As Long
-        Dim v As Long = 0
-        If n < 0 Then n = b.Length - from
-        For i = n - 1 To 0 Step -1 : v = (v << 8) Or b(from + i) : Next
-        Return v
-    End Function
-
-    Private Shared Function SqlDate(days As Long, ticks300 As Long) As Object
-        Return DateText(New DateTime(1900, 1, 1).AddDays(days).AddMilliseconds(Math.Round(ticks300 / 0.3)))
-    End Function
-
-    Private Shared Function DateText(d As DateTime) As String
-        Return d.ToString(If(d.Millisecond = 0, "yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd HH:mm:ss.fff"), CultureInfo.InvariantCulture)
-    End Function
-
-    ''' <summary>Reads one parameter's TYPE_INFO and value; integers come back as Long, bits as 0/1, dates as text.</summary>
+    ''' <summary>Reads one parameter's TYPE_INFO and value: the int, bit and nvarchar types the program sends.</summary>
     Public Function Value() As Object
         Dim t = U8()
         Select Case t
-            Case &H1F : Return DBNull.Value
-            Case &H30, &H32 : Return CLng(U8())
-            Case &H34 : Return CLng(BitConverter.ToInt16(Take(2), 0))
-            Case &H38 : Return CLng(I32())
-            Case &H7F : Return BitConverter.ToInt64(Take(8), 0)
-            Case &H3B : Return CDbl(BitConverter.ToSingle(Take(4), 0))
-            Case &H3E : Return BitConverter.ToDouble(Take(8), 0)
-            Case &H3D : Dim b = Take(8) : Return SqlDate(BitConverter.ToInt32(b, 0), BitConverter.ToUInt32(b, 4))
-            Case &H26, &H68, &H6D, &H6F, &H24
+            Case &H26, &H68
                 U8()
                 Dim n = U8()
                 If n = 0 Then Return DBNull.Value
                 Dim b = Take(n)
-                Select Case t
-                    Case &H26 : Return If(n = 1, CLng(b(0)), If(n = 2, CLng(BitConverter.ToInt16(b, 0)), If(n = 4, CLng(BitConverter.ToInt32(b, 0)), BitConverter.ToInt64(b, 0))))
-                    Case &H68 : Return If(b(0) <> 0, 1L, 0L)
-                    Case &H6D : Return If(n = 4, CDbl(BitConverter.ToSingle(b, 0)), BitConverter.ToDouble(b, 0))
-                    Case &H6F : Return If(n = 4, SqlDate(BitConverter.ToUInt16(b, 0), BitConverter.ToUInt16(b, 2) * 18000L), SqlDate(BitConverter.ToInt32(b, 0), BitConverter.ToUInt32(b, 4)))
-                    Case Else : Return New Guid(b).ToString()
-                End Select
-            Case &H6A, &H6C
-                U8() : U8()
-                Dim scale = U8(), n = U8()
-                If n = 0 Then Return DBNull.Value
-                Dim positive = U8() = 1, mag = Take(n - 1)
-                Dim m(15) As Byte
-                Array.Copy(mag, m, Math.Min(16, mag.Length))
-                Dim v As New Decimal(CInt(Le(m, 0, 4)), CInt(Le(m, 4, 4)), CInt(Le(m, 8, 4)), Not positive, CByte(scale))
-                If Decimal.Truncate(v) = v AndAlso Math.Abs(v) < 9.0E+18D Then Return CLng(v)
-                Return CDbl(v)
-            Case &HE7, &HEF, &HA7, &HAF, &HA5, &HAD
+                If t = &H68 Then Return If(b(0) <> 0, 1L, 0L)
+                Return If(n = 1, CLng(b(0)), If(n = 2, CLng(BitConverter.ToInt16(b, 0)), If(n = 4, CLng(BitConverter.ToInt32(b, 0)), BitConverter.ToInt64(b, 0))))
+            Case &HE7, &HEF
                 Dim max = U16()
-                If t <> &HA5 AndAlso t <> &HAD Then Take(5)
+                Take(5)
                 Dim b As Byte()
                 If max = &HFFFF Then
                     b = Plp()
@@ -262,16 +220,7 @@ Public Class WireReader
                     Dim n = U16()
                     b = If(n = &HFFFF, Nothing, Take(n))
                 End If
-                If b Is Nothing Then Return DBNull.Value
-                If t = &HA5 OrElse t = &HAD Then Return b
-                Return If(t = &HE7 OrElse t = &HEF, Encoding.Unicode.GetString(b), Encoding.GetEncoding(1252).GetString(b))
-            Case &H63, &H23, &H22
-                I32()
-                If t <> &H22 Then Take(5)
-                Dim n = I32()
-                If n = -1 Then Return DBNull.Value
-                Dim b = Take(n)
-                Return If(t = &H63, Encoding.Unicode.GetString(b), If(t = &H23, Encoding.GetEncoding(1252).GetString(b), CObj(b)))
+                Return If(b Is Nothing, CObj(DBNull.Value), Encoding.Unicode.GetString(b))
         End Select
         Throw New SqlError(50000, "Parameter type 0x" & Hex(t) & " is not supported by the SQL Server stand-in.")
     End Function

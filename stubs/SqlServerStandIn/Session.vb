@@ -16,7 +16,7 @@ Public Class Session
 
     Public ReadOnly Db As String
     Public PacketSize As Integer = 4096
-    Private Conn As SqliteConnection, NoCount As Boolean, InTran As Boolean, TranId As Long
+    Private Conn As SqliteConnection
 
     Public Sub New(name As String)
         Db = name
@@ -27,12 +27,6 @@ Public Class Session
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Conn.Dispose()
-    End Sub
-
-    ''' <summary>The pool's RESETCONNECTION flag: roll back and forget SET options.</summary>
-    Public Sub Reset(keepTransaction As Boolean)
-        If InTran AndAlso Not keepTransaction Then Exec("ROLLBACK") : InTran = False
-        NoCount = False
     End Sub
 
     Private Sub Exec(sql As String, ParamArray args As Object())
@@ -89,8 +83,6 @@ Public Class Session
     Private Sub Execute(p As Plan, params As List(Of KeyValuePair(Of String, Object)), w As TdsWriter, doneTok As Integer)
         Dim count As Long = 0
         Select Case p.Kind
-            Case "noop"
-            Case "nocount" : NoCount = p.Arg = "ON"
             Case "error"
                 If p.Table IsNot Nothing AndAlso Not TableExists(p.Table) Then Throw Missing(4902, p.Table)
                 Throw New SqlError(p.ErrNo, p.ErrMsg)
@@ -126,10 +118,8 @@ Public Class Session
                     count += RunSql(s, params, w)
                     CheckView(s)
                 Next
-                If p.Verb = "BEGIN" Then InTran = True
-                If p.Verb = "COMMIT" OrElse p.Verb = "ROLLBACK" Then InTran = False
         End Select
-        w.Done(doneTok, If(p.Counted AndAlso Not NoCount, &H11, 1), p.CurCmd, count)
+        w.Done(doneTok, If(p.Counted, &H11, 1), p.CurCmd, count)
     End Sub
 
     ''' <summary>SQL Server checks a view's columns when it is created, SQLite only when it is read.</summary>
@@ -150,7 +140,6 @@ Public Class Session
 
     ''' <summary>Runs one SQLite statement; a result set is sent as COLMETADATA and ROWs. Returns rows or affected rows.</summary>
     Private Function RunSql(sql As String, params As List(Of KeyValuePair(Of String, Object)), w As TdsWriter) As Long
-        If Program.Trace Then Console.WriteLine("[" & Db & "] " & sql)
         Using cmd As New SqliteCommand(sql, Conn)
             If params IsNot Nothing Then
                 For Each kv In params
@@ -246,27 +235,4 @@ Public Class Session
         Next
         Return New SqlError(50000, m)
     End Function
-
-    ''' <summary>Transaction manager request (packet type 14) from SqlConnection.BeginTransaction / Commit / Rollback.</summary>
-    Public Sub TransactionRequest(d As Byte(), w As TdsWriter)
-        Dim req = BitConverter.ToUInt16(d, BitConverter.ToInt32(d, 0))
-        Try
-            Select Case req
-                Case 5
-                    Exec("BEGIN") : InTran = True : TranId += 1
-                    w.EnvChangeBytes(8, BitConverter.GetBytes(TranId), New Byte() {})
-                Case 7, 8
-                    If InTran Then Exec(If(req = 7, "COMMIT", "ROLLBACK"))
-                    InTran = False
-                    w.EnvChangeBytes(If(req = 7, 9, 10), New Byte() {}, BitConverter.GetBytes(TranId))
-                Case 9
-                Case Else
-                    Throw New SqlError(50000, "Transaction request " & req & " is not supported by the SQL Server stand-in.")
-            End Select
-            w.Done(&HFD, 0, 0, 0)
-        Catch ex As Exception
-            Dim e = If(TryCast(ex, SqlError), MapError(ex, Nothing))
-            w.Error(e.Number, 16, e.Message) : w.Done(&HFD, 2, 0, 0)
-        End Try
-    End Sub
 End Class

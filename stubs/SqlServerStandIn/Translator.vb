@@ -34,7 +34,7 @@ End Class
 
 ''' <summary>What to do for one statement.</summary>
 Public Class Plan
-    ''' <summary>sql, noop, error, addcols, reindex, truncate, nocount.</summary>
+    ''' <summary>sql, error, addcols, reindex, truncate.</summary>
     Public Kind As String = "sql"
     Public Sqls As New List(Of String)
     Public Table As String, Arg As String
@@ -46,8 +46,7 @@ End Class
 
 Public Module Translator
     Private ReadOnly Starters As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
-        "CREATE", "ALTER", "INSERT", "UPDATE", "DELETE", "DROP", "SELECT", "TRUNCATE", "SET", "DECLARE",
-        "BEGIN", "COMMIT", "ROLLBACK", "EXEC", "EXECUTE", "IF"}
+        "CREATE", "ALTER", "INSERT", "UPDATE", "DELETE", "DROP", "SELECT", "TRUNCATE"}
 
     Public Function Scan(sql As String) As List(Of Tok)
         Dim r As New List(Of Tok), i = 0, sp = False, n = sql.Length
@@ -140,12 +139,9 @@ Public Module Translator
         Select Case t.Up
             Case "SELECT"
                 Return Not {"UNION", "ALL", "EXCEPT", "INTERSECT"}.Contains(prev) AndAlso
-                    Not (first = "CREATE" AndAlso second = "VIEW") AndAlso Not (first = "INSERT" AndAlso Not sawValues) AndAlso first <> "WITH"
-            Case "UPDATE", "DELETE" : Return prev <> "ON" AndAlso first <> "WITH"
+                    Not (first = "CREATE" AndAlso second = "VIEW") AndAlso Not (first = "INSERT" AndAlso Not sawValues)
+            Case "UPDATE", "DELETE" : Return prev <> "ON"
             Case "DROP" : Return first <> "ALTER"
-            Case "SET" : Return first <> "UPDATE" AndAlso first <> "ALTER" AndAlso prev <> "DELETE" AndAlso prev <> "UPDATE"
-            Case "IF" : Return first <> "CREATE" AndAlso first <> "DROP"
-            Case "INSERT" : Return first <> "WITH"
         End Select
         Return True
     End Function
@@ -173,21 +169,12 @@ Public Module Translator
 
     ''' <summary>Expression-level rewrites shared by all statements.</summary>
     Public Sub RewriteExpressions(t As List(Of Tok))
-        ' dbo. prefixes and table hints
-        For k = t.Count - 2 To 0 Step -1
-            If (t(k).Kind = "w"c OrElse t(k).Kind = "i"c) AndAlso t(k).Bare.Equals("dbo", StringComparison.OrdinalIgnoreCase) AndAlso t(k + 1).Is(".") Then
-                Replace(t, k, k + 1)
-            ElseIf t(k).Is("WITH") AndAlso t(k + 1).Is("(") AndAlso k + 2 < t.Count AndAlso t(k + 2).Is("NOLOCK", "ROWLOCK", "UPDLOCK", "READPAST", "HOLDLOCK") Then
-                Replace(t, k, FindClose(t, k + 1))
-            End If
-        Next
         ' functions, innermost first
         For k = t.Count - 2 To 0 Step -1
             If t(k).Kind = "w"c AndAlso t(k + 1).Is("(") Then RewriteCall(t, k, FindClose(t, k + 1))
         Next
         ' + next to text becomes ||
         For k = 0 To t.Count - 1
-            If t(k).Is("@@IDENTITY") Then t(k) = New Tok("r"c, "last_insert_rowid()", t(k).Sp)
             If t(k).Is("+") AndAlso ((k > 0 AndAlso (t(k - 1).Kind = "s"c OrElse t(k - 1).Txt)) OrElse
                                     (k + 1 < t.Count AndAlso (t(k + 1).Kind = "s"c OrElse t(k + 1).Txt))) Then t(k).Text = "||"
         Next
@@ -198,12 +185,9 @@ Public Module Translator
         Select Case t(k).Up
             Case "GETDATE"
                 Replace(t, k, close, New Tok("r"c, "datetime('now','localtime')"))
-            Case "SCOPE_IDENTITY"
-                Replace(t, k, close, New Tok("r"c, "last_insert_rowid()"))
             Case "ISNULL"
                 t(k).Text = "ifnull"
                 If args.Count = 2 AndAlso args(1).Count = 1 AndAlso args(1)(0).Kind = "s"c Then t(k).Txt = True : t(close).Txt = True
-            Case "LEN" : t(k).Text = "length"
             Case "SUBSTRING" : t(k).Text = "substr"
             Case "SERVERPROPERTY"
                 If args.Count = 1 AndAlso args(0)(0).Text.Equals("'ProductVersion'", StringComparison.OrdinalIgnoreCase) Then
@@ -233,22 +217,18 @@ Public Module Translator
         End Select
     End Sub
 
-    ''' <summary>Removes CLUSTERED, ON [PRIMARY], TEXTIMAGE_ON [PRIMARY] and WITH (index options) from DDL.</summary>
+    ''' <summary>Removes CLUSTERED, NONCLUSTERED, ON [PRIMARY] and TEXTIMAGE_ON [PRIMARY] from DDL.</summary>
     Private Sub CleanDdl(t As List(Of Tok))
         For k = t.Count - 1 To 0 Step -1
             If t(k).Is("CLUSTERED", "NONCLUSTERED") Then
                 Replace(t, k, k)
             ElseIf t(k).Is("ON", "TEXTIMAGE_ON") AndAlso k + 1 < t.Count AndAlso t(k + 1).Kind = "i"c AndAlso t(k + 1).Bare.Equals("PRIMARY", StringComparison.OrdinalIgnoreCase) Then
                 Replace(t, k, k + 1)
-            ElseIf t(k).Is("WITH") AndAlso k > 0 AndAlso t(k - 1).Is(")") AndAlso k + 1 < t.Count AndAlso t(k + 1).Is("(") Then
-                Replace(t, k, FindClose(t, k + 1))
-            ElseIf t(k).Is("WITH") AndAlso k + 1 < t.Count AndAlso t(k + 1).Is("CHECK", "NOCHECK") Then
-                Replace(t, k, k + 1)
             End If
         Next
     End Sub
 
-    ''' <summary>Column definition: strips brackets and (max) from the type, IDENTITY, COLLATE and the like.</summary>
+    ''' <summary>Column definition: strips brackets and (max) from the type, and takes IDENTITY out.</summary>
     Private Function ColumnDef(c As List(Of Tok), ByRef identity As String) As List(Of Tok)
         Dim r As New List(Of Tok) From {c(0)}, k = 1
         identity = Nothing
@@ -261,7 +241,6 @@ Public Module Translator
                 If Not a.Trim().Equals("max", StringComparison.OrdinalIgnoreCase) Then ty &= "(" & a & ")"
                 k = close + 1
             End If
-            If Regex.IsMatch(ty, "^n?(var)?char|^n?text", RegexOptions.IgnoreCase) Then ty &= " COLLATE NOCASE"
             r.Add(New Tok("r"c, ty))
         End If
         While k < c.Count
@@ -272,11 +251,7 @@ Public Module Translator
                     identity = Join(c.GetRange(k + 2, close - k - 2))
                     k = close
                 End If
-            ElseIf c(k).Is("NOT") AndAlso k + 2 < c.Count AndAlso c(k + 1).Is("FOR") Then
-                k += 2
-            ElseIf c(k).Is("COLLATE") Then
-                k += 1
-            ElseIf Not c(k).Is("ROWGUIDCOL", "SPARSE") Then
+            Else
                 r.Add(c(k))
             End If
             k += 1
@@ -297,17 +272,9 @@ Public Module Translator
         Dim w0 = t(0).Up, w1 = If(t.Count > 1, t(1).Up, ""), p As New Plan With {.Verb = w0}
         Dim unsupported = Fail(50000, "The SQL Server stand-in (SQLite) does not support this statement: " & Left(Join(t), 80))
         Select Case w0
-            Case "SET"
-                If w1 = "NOCOUNT" AndAlso t.Count > 2 Then Return New Plan With {.Kind = "nocount", .Arg = t(2).Up}
-                Return New Plan With {.Kind = "noop"}
-            Case "BEGIN", "COMMIT", "ROLLBACK"
-                If w0 = "BEGIN" AndAlso w1 <> "TRAN" AndAlso w1 <> "TRANSACTION" Then Return unsupported
-                p.Sqls.Add(If(w0 = "BEGIN", "BEGIN", w0)) : Return p
             Case "TRUNCATE"
                 If t.Count < 3 Then Return unsupported
                 Return New Plan With {.Kind = "truncate", .Table = t(2).Bare}
-            Case "DECLARE", "EXEC", "EXECUTE", "IF", "WITH"
-                Return unsupported
         End Select
         If w0 = "ALTER" AndAlso w1 = "INDEX" Then
             Dim onAt = t.FindIndex(Function(x) x.Is("ON"))
@@ -321,17 +288,6 @@ Public Module Translator
         RewriteExpressions(t)
         If w0 = "CREATE" AndAlso w1 = "TABLE" Then Return CreateTable(t)
         If w0 = "ALTER" AndAlso w1 = "TABLE" AndAlso t.Count > 3 AndAlso t(3).Is("ADD") Then Return AlterAdd(t)
-        If w0 = "DELETE" AndAlso Not t(1).Is("FROM") Then t.Insert(1, New Tok("w"c, "FROM"))
-        If w0 = "INSERT" AndAlso Not t(1).Is("INTO") Then t.Insert(1, New Tok("w"c, "INTO"))
-        If w0 = "SELECT" Then
-            Dim k = If(t.Count > 1 AndAlso t(1).Is("DISTINCT"), 2, 1)
-            If k + 1 < t.Count AndAlso t(k).Is("TOP") Then
-                Dim e = If(t(k + 1).Is("("), FindClose(t, k + 1), k + 1)
-                Dim n = Join(t.GetRange(k + 1, e - k))
-                Replace(t, k, e)
-                t.Add(New Tok("r"c, "LIMIT " & n))
-            End If
-        End If
         p.CurCmd = If(w0 = "SELECT", &HC1, If(w0 = "INSERT", &HC3, If(w0 = "DELETE", &HC4, If(w0 = "UPDATE", &HC5, 0))))
         p.Counted = p.CurCmd <> 0
         If w0 = "DROP" Then p.Arg = w1.ToLowerInvariant() : p.Table = If(t.Count > 2, t.Last().Bare, "")
