@@ -119,7 +119,7 @@ Public Module Translator
         For Each t In toks
             If t.Is("(") Then d += 1
             If t.Is(")") Then d -= 1
-            If d = 0 AndAlso t.Is(";") Then
+            If d = 0 AndAlso t.Is(";") AndAlso Not IsModule(cur) Then
                 If cur.Count > 0 Then r.Add(cur)
                 cur = New List(Of Tok) : sawValues = False : Continue For
             End If
@@ -133,9 +133,14 @@ Public Module Translator
         Return r
     End Function
 
+    ''' <summary>A trigger, procedure or function takes the rest of the batch as its body.</summary>
+    Private Function IsModule(cur As List(Of Tok)) As Boolean
+        Return cur.Count > 1 AndAlso (cur(0).Up = "CREATE" OrElse cur(0).Up = "ALTER") AndAlso {"TRIGGER", "PROCEDURE", "PROC", "FUNCTION"}.Contains(cur(1).Up)
+    End Function
+
     Private Function StartsNew(cur As List(Of Tok), t As Tok, sawValues As Boolean) As Boolean
         Dim first = cur(0).Up, second = If(cur.Count > 1, cur(1).Up, ""), prev = cur.Last().Up
-        If (first = "CREATE" OrElse first = "ALTER") AndAlso {"TRIGGER", "PROCEDURE", "PROC", "FUNCTION"}.Contains(second) Then Return False
+        If IsModule(cur) Then Return False
         Select Case t.Up
             Case "SELECT"
                 Return Not {"UNION", "ALL", "EXCEPT", "INTERSECT"}.Contains(prev) AndAlso
