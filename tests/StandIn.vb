@@ -52,8 +52,8 @@ Public Module StandIn
         Directory.Delete(folder, True)
     End Sub
 
-    Public Function Connection(ByVal database As String, Optional ByVal server As String = Nothing) As String
-        Return "server=" & If(server, StandIn.Server) & ";database=" & database & ";uid=" & User & ";pwd=" & Password
+    Public Function Connection(ByVal database As String) As String
+        Return "server=" & Server & ";database=" & database & ";uid=" & User & ";pwd=" & Password
     End Function
 
     Public Function Scalar(ByVal database As String, ByVal sql As String) As Object
