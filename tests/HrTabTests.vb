@@ -2,14 +2,6 @@ Imports Microsoft.Win32
 
 <Collection("Form1")>
 Public Class HrTabTests
-    Private Shared Sub SaveHrRegistry(ByVal storedPassword As String)
-        Dim key As RegistryKey = Registry.LocalMachine.CreateSubKey("Software\Tiger\HR")
-        key.SetValue("ServerName", StandIn.Server)
-        key.SetValue("DatabaseName", "HR")
-        key.SetValue("UserID", StandIn.User)
-        key.SetValue("Password2", storedPassword)
-    End Sub
-
     Private Shared Function HrFields(ByVal main As Form) As String()
         Return {"txtServerNameHR", "txtDBNameHR", "txtUserNameHR", "txtPWDHR"}.Select(Function(n) Ui.Find(Of TextBox)(main, n).Text).ToArray()
     End Function
@@ -23,7 +15,7 @@ Public Class HrTabTests
         Dim session As Ui = Ui.Run(
             Sub(s)
                 StandIn.Attendance(s)
-                SaveHrRegistry("#" & New ConnectionDBTigerHikvision.MyCrypt().Encrypt(StandIn.Password))
+                StandIn.SaveHrRegistry("#" & New ConnectionDBTigerHikvision.MyCrypt().Encrypt(StandIn.Password))
                 Dim main As Form = s.Open()
                 Dim ckDB As CheckBox = Ui.Find(Of CheckBox)(main, "ckDB")
                 ckDB.Checked = True
@@ -33,7 +25,7 @@ Public Class HrTabTests
                 ckDB.Checked = False
                 Assert.Equal({"TabPage1"}, Pages(main))
 
-                SaveHrRegistry("wrong")
+                StandIn.SaveHrRegistry("wrong")
                 ckDB.Checked = True
                 Assert.Equal(1, Ui.Find(Of TabControl)(main, "TabControl1").SelectedIndex)
                 Assert.Equal({"", "", "", ""}, HrFields(main))

@@ -112,6 +112,15 @@ Public Module StandIn
         key.SetValue("Password", storedPassword)
     End Sub
 
+    ''' <summary>The HR key as Button5 writes it, for the HR database.</summary>
+    Public Sub SaveHrRegistry(ByVal storedPassword As String)
+        Dim key As RegistryKey = Registry.LocalMachine.CreateSubKey("Software\Tiger\HR")
+        key.SetValue("ServerName", Server)
+        key.SetValue("DatabaseName", "HR")
+        key.SetValue("UserID", User)
+        key.SetValue("Password2", storedPassword)
+    End Sub
+
     Public ReadOnly Property Photos As String
         Get
             Return Path.Combine(folder, "photos")
