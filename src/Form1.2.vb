@@ -33,6 +33,7 @@ Partial Public Class Form1
         ' The registry values are written before any database work. They stay saved even if a
         ' later step throws.
         regkey.SetValue("Password", zPwdDB_tmp)
+        regkey.Close()
 
         '------------------------------------------------------------------------------------------------
         '20161220
@@ -246,9 +247,11 @@ Partial Public Class Form1
         mtmp_adocommand = zoconn.ExecuteScalar("", Nothing)
 
         ' If the table has no rows, the scalar is Nothing, and Nothing compares equal to "" here.
+        ' The password comes from the DefaultAdminPassword setting of the program's .config file.
         If mtmp_adocommand = "" Then
-            zoconn.sqlStr = "INSERT INTO  [ZFM_User] ([UserName],[PWD],[IsTiger]) values('admin','admin',0)"
+            zoconn.sqlStr = "INSERT INTO  [ZFM_User] ([UserName],[PWD],[IsTiger]) values('admin',?,0)"
             zoconn.cmdTxt()
+            zoconn.sqlParameter_Value("@PWD", "NV", My.Settings.DefaultAdminPassword)
             zoconn.ExecuteNonQuery()
         End If
 

@@ -35,6 +35,7 @@ Partial Public Class Form1
         RegKey.SetValue("DatabaseName", dbName)
         RegKey.SetValue("UserID", uID)
         RegKey.SetValue("Password2", pwd)
+        RegKey.Close()
 
 
         ' The connection is built from the plain text in the box, not from the encrypted registry
@@ -47,8 +48,8 @@ Partial Public Class Form1
         ' The registry values are already written here, so if the connection fails to open they
         ' stay saved.
         If objConnection.State = ConnectionState.Closed Then objConnection.Open()
-        ' Errors are swallowed, so a rerun against an existing table fails at CREATE and the two
-        ' default constraints are not added again.
+        ' A rerun against an existing table fails at CREATE with 2714, which is passed over, and the
+        ' two default constraints are not added again. Any other error is shown and ends the save.
         Try
             objCommand.CommandText = "CREATE TABLE [PNT_PersonForTigerWeb]([PID] [numeric](18, 0) IDENTITY(1,1) NOT NULL,[personid] [numeric](18, 0) NULL,[PersonCode] [nvarchar](50) NULL,[PersonCardID] [nvarchar](50) NULL,[FnameT] [nvarchar](250) NULL,[LnameT] [nvarchar](250) NULL,[FnameE] [nvarchar](250) NULL,[LnameE] [nvarchar](250) NULL,[Cmb1ID] [numeric](18, 0) NULL,[Cmb2ID] [numeric](18, 0) NULL,[PositionID] [numeric](18, 0) NULL,[CompanyID] [numeric](18, 0) NULL,[Action_] [nvarchar](50) NULL,[isUpdate] [bit] NULL,[CommitDate] [datetime] NULL,CONSTRAINT [PK_PNT_PersonForTigerWeb] PRIMARY KEY CLUSTERED ([PID] ASC) ON [PRIMARY] ) ON [PRIMARY]"
             objCommand.ExecuteNonQuery()
@@ -56,33 +57,36 @@ Partial Public Class Form1
             objCommand.ExecuteNonQuery()
             objCommand.CommandText = "ALTER TABLE [PNT_PersonForTigerWeb] ADD CONSTRAINT [DF_PNT_PersonForTigerWeb_CommitDate] DEFAULT (getdate()) FOR [CommitDate]"
             objCommand.ExecuteNonQuery()
+        Catch ex As SqlException When ex.Number = 2714
         Catch ex As Exception
-
+            objConnection.Close()
+            MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
         End Try
 
         ' This is a separate Try so the trigger is still attempted when the table already exists.
         ' If the trigger already exists, it is kept unchanged.
         Try
-            ' A resignstatus change logs a 'delete' row. A change to the listed fields logs an
-            ' 'update' row only when the person's company has ChkSendPersonToFingerScan=1.
+            ' A resignstatus change logs a 'delete' row for each person the update changes. A change
+            ' to the listed fields logs an 'update' row for each of those persons whose company has
+            ' ChkSendPersonToFingerScan=1.
             objCommand.CommandText = "CREATE trigger [Person_TriggerForTigerweb] on [PNT_Person] after UPDATE " & _
             "as " & _
-            "declare @PersonID numeric,@PersonCode varchar(50),@PersonCardID varchar(50),@FnameT varchar(100)," & _
-            "@LnameT varchar(100),@FnameE varchar(100),@LnameE varchar(100),@Cmb1ID numeric,@Cmb2ID numeric,@PositionID numeric,@CompanyID numeric," & _
-            "@user varchar(20), @activity varchar(20); SET NOCOUNT ON; " & _
-            "IF UPDATE(resignstatus) BEGIN SELECT @PersonID = PersonID,@PersonCardID=PersonCardID from deleted i; " & _
+            "SET NOCOUNT ON; " & _
+            "IF UPDATE(resignstatus) BEGIN " & _
             "INSERT into PNT_PersonForTigerWeb(personid,PersonCardID,Action_) " & _
-            "values (@PersonID,@PersonCardID,'delete'); END " & _
+            "SELECT PersonID,PersonCardID,'delete' from deleted i; END " & _
             "IF UPDATE(PersonCode) or UPDATE(PersonCardID) or Update(FnameT) or UPDATE(LnameT) or UPDATE(FnameE) or UPDATE(LnameE) or UPDATE(Cmb1ID) or UPDATE(Cmb2ID) or UPDATE(PositionID) " & _
-            "BEGIN SELECT @PersonID = PersonID ,@PersonCode = PersonCode ,@PersonCardID = PersonCardID,@FnameT = FnameT,@LnameT = LnameT," & _
-            "@FnameE = FnameE,@LnameE = LnameE,@Cmb1ID = Cmb1ID,@Cmb2ID = Cmb2ID,@PositionID = PositionID,@CompanyID = CompanyID from inserted i where exists (SELECT * from COM_Company b where ChkSendPersonToFingerScan=1 and i.CompanyID = b.ID_Company); " & _
-            "if NOT @PersonID is null BEGIN INSERT into PNT_PersonForTigerWeb(personid,PersonCode,PersonCardID,FnameT,LnameT,FnameE,LnameE,Cmb1ID,Cmb2ID,PositionID,CompanyID,Action_) " & _
-            "values (@PersonID,@PersonCode,@PersonCardID,@FnameT,@LnameT,@FnameE,@LnameE,@Cmb1ID,@Cmb2ID,@PositionID,@CompanyID,'update'); " & _
-            "END END"
+            "BEGIN INSERT into PNT_PersonForTigerWeb(personid,PersonCode,PersonCardID,FnameT,LnameT,FnameE,LnameE,Cmb1ID,Cmb2ID,PositionID,CompanyID,Action_) " & _
+            "SELECT PersonID,PersonCode,PersonCardID,FnameT,LnameT,FnameE,LnameE,Cmb1ID,Cmb2ID,PositionID,CompanyID,'update' from inserted i where exists (SELECT * from COM_Company b where ChkSendPersonToFingerScan=1 and i.CompanyID = b.ID_Company); " & _
+            "END"
 
             objCommand.ExecuteNonQuery()
+        Catch ex As SqlException When ex.Number = 2714
         Catch ex As Exception
-
+            objConnection.Close()
+            MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
         End Try
         objConnection.Close()
 
@@ -111,6 +115,7 @@ Partial Public Class Form1
         Dim cmd As New connExecute(0)
 
         Dim datetimeNow As String
+        Dim failure As String = ""
         For Each itm As DataRow In ds.Tables("ZFP_Person").Rows
             Dim strFile As String
             ' Appending "" turns a DBNull card ID into an empty string, which gives "<path>\.jpg".
@@ -126,6 +131,7 @@ Partial Public Class Form1
                     cmd.cmdConnection()
                     cmd.ExecuteNonQuery()
                 Catch ex As Exception
+                    failure = ex.Message
                 End Try
             Else
                 Try
@@ -134,11 +140,16 @@ Partial Public Class Form1
                     cmd.cmdConnection()
                     cmd.ExecuteNonQuery()
                 Catch exx As Exception
+                    failure = exx.Message
                 End Try
             End If
 
         Next
         cmd.Close()
-        MessageBox.Show("เช็ครูปภาพในพาท สำเร็จ", "ข้อความ", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        If failure <> "" Then
+            MessageBox.Show(failure, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        Else
+            MessageBox.Show("เช็ครูปภาพในพาท สำเร็จ", "ข้อความ", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        End If
     End Sub
 End Class

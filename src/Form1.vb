@@ -170,8 +170,9 @@ Partial Public Class Form1
             zkDatabase.Text = TDBName
             zkUser.Text = TUID
             zkPWD.Text = TPW
+            Dim conDB As connExecute = Nothing
             Try
-                Dim conDB As New connExecute(0)
+                conDB = New connExecute(0)
                 conDB.Open()
                 Dim reader As IDataReader
                 ' Settings come from the row with id=1. If more rows were read, the last one would
@@ -197,6 +198,7 @@ Partial Public Class Form1
                     LoadRegistyHR()
                 End If
             Catch ex As Exception
+                If conDB IsNot Nothing Then conDB.Close()
                 txt_Path_server.Text = ""
                 txt_Path_Web.Text = ""
                 ckDB.Checked = False

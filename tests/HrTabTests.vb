@@ -46,21 +46,53 @@ Public Class HrTabTests
         Return main
     End Function
 
+    Private Shared hrTables As Boolean
+
+    ''' <summary>The HR program's own COM_Company and PNT_Person in the HR database, made once.</summary>
+    Private Shared Sub HrProgramTables()
+        If hrTables Then Return
+        StandIn.Execute("HR", "CREATE TABLE [COM_Company]([ID_Company] [numeric](18, 0) NOT NULL,[CompanyName] [nvarchar](100) NULL,[ChkSendPersonToFingerScan] [bit] NULL)")
+        StandIn.Execute("HR", "insert into COM_Company(ID_Company,CompanyName,ChkSendPersonToFingerScan) values(1,'บริษัท ก',0)")
+        StandIn.Execute("HR", "insert into COM_Company(ID_Company,CompanyName,ChkSendPersonToFingerScan) values(2,'บริษัท ข',1)")
+        StandIn.Execute("HR", "CREATE TABLE [PNT_Person]([PersonID] [numeric](18, 0) NOT NULL,[PersonCode] [nvarchar](50) NULL,[PersonCardID] [nvarchar](50) NULL," &
+                        "[FnameT] [nvarchar](100) NULL,[LnameT] [nvarchar](100) NULL,[FnameE] [nvarchar](100) NULL,[LnameE] [nvarchar](100) NULL,[Cmb1ID] [numeric](18, 0) NULL," &
+                        "[Cmb2ID] [numeric](18, 0) NULL,[PositionID] [numeric](18, 0) NULL,[CompanyID] [numeric](18, 0) NULL,[resignstatus] [bit] NULL)")
+        For Each person As String In {"1,'1001',1", "2,'1002',2", "3,'1003',2", "4,'1004',9"}
+            StandIn.Execute("HR", "insert into PNT_Person(PersonID,PersonCardID,CompanyID) values(" & person & ")")
+        Next
+        hrTables = True
+    End Sub
+
     <Fact>
     Public Sub SaveHrWritesTheSettingsAndCreatesTheChangeLogTable()
+        HrProgramTables()
         Dim session As Ui = Ui.Run(
             Sub(s)
                 Dim main As Form = OpenHrTab(s)
+                ' The other stand-in's HR database has no PNT_Person, so the trigger cannot be made.
+                StandIn.Fill(main, "txtServerNameHR", StandIn.OldServer)
+                Ui.Click(main, "Button5")
+                StandIn.Fill(main, "txtServerNameHR", StandIn.Server)
+                Ui.Click(main, "Button5")
                 Ui.Click(main, "Button5")
                 main.Close()
             End Sub)
-        Assert.Equal({"ข้อความ: บันทึกการติดตั้งค่า เรียบร้อย"}, session.Boxes)
+        Assert.Equal(3, session.Boxes.Count)
+        Assert.StartsWith("Error: The object 'PNT_Person' does not exist or is invalid for this operation.", session.Boxes(0))
+        Assert.Equal({"ข้อความ: บันทึกการติดตั้งค่า เรียบร้อย", "ข้อความ: บันทึกการติดตั้งค่า เรียบร้อย"}, session.Boxes.Skip(1))
         Dim key As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Tiger\HR")
         Assert.Equal("HR", key.GetValue("DatabaseName"))
         Dim stored As String = CStr(key.GetValue("Password2"))
         Assert.StartsWith("#", stored)
         Assert.Equal(StandIn.Password, New ConnectionDBTigerHikvision.MyCrypt().Decrypt(stored.Substring(1), "CHANGE_ME_DECRYPT_KEY"))
         Assert.Equal(0L, Convert.ToInt64(StandIn.Scalar("HR", "select count(*) from PNT_PersonForTigerWeb")))
+
+        ' One update of several persons logs each of them; an 'update' only where the company sends them.
+        StandIn.Execute("HR", "update PNT_Person set resignstatus=1")
+        StandIn.Execute("HR", "update PNT_Person set FnameT=N'ชื่อ' where CompanyID<>1")
+        Assert.Equal(4L, Convert.ToInt64(StandIn.Scalar("HR", "select count(*) from PNT_PersonForTigerWeb where Action_='delete'")))
+        Assert.Equal(2L, Convert.ToInt64(StandIn.Scalar("HR", "select count(*) from PNT_PersonForTigerWeb where Action_='update' and personid in (2,3) and FnameT=N'ชื่อ'")))
+        Assert.Equal(2L, Convert.ToInt64(StandIn.Scalar("HR", "select count(*) from PNT_PersonForTigerWeb where Action_='update'")))
     End Sub
 
     <Fact>
@@ -84,9 +116,7 @@ Public Class HrTabTests
 
     <Fact>
     Public Sub CompaniesSavesTheTickedBoxes()
-        StandIn.Execute("HR", "CREATE TABLE [COM_Company]([ID_Company] [numeric](18, 0) NOT NULL,[CompanyName] [nvarchar](100) NULL,[ChkSendPersonToFingerScan] [bit] NULL)")
-        StandIn.Execute("HR", "insert into COM_Company(ID_Company,CompanyName,ChkSendPersonToFingerScan) values(1,'บริษัท ก',0)")
-        StandIn.Execute("HR", "insert into COM_Company(ID_Company,CompanyName,ChkSendPersonToFingerScan) values(2,'บริษัท ข',1)")
+        HrProgramTables()
         Dim names As New List(Of String)
         Dim session As Ui = Ui.Run(
             Sub(s)

@@ -113,14 +113,70 @@ Public Class Session
                     Exec("ROLLBACK TO addcols") : Exec("RELEASE addcols")
                     Throw
                 End Try
+            Case "default"
+                If Not TableExists(p.Table) Then Throw Missing(4902, p.Table)
+                If Not Column("SELECT name FROM pragma_table_info(@a0)", p.Table).Contains(p.Arg, StringComparer.OrdinalIgnoreCase) Then
+                    Throw New SqlError(1752, "Column '" & p.Arg & "' in table '" & p.Table & "' is invalid for creating a default constraint.")
+                End If
+                RunSql(p.Sqls(0), Nothing, w)
+            Case "trigger"
+                If Not TableExists(p.Table) Then Throw New SqlError(8197, "The object '" & p.Table & "' does not exist or is invalid for this operation.")
+                Exec("CREATE TABLE IF NOT EXISTS __triggers (name TEXT PRIMARY KEY COLLATE NOCASE, tbl TEXT COLLATE NOCASE, body TEXT)")
+                If TableExists(p.Arg) OrElse Column("SELECT name FROM __triggers WHERE name = @a0", p.Arg).Count > 0 Then
+                    Throw New SqlError(2714, "There is already an object named '" & p.Arg & "' in the database.")
+                End If
+                Exec("INSERT INTO __triggers VALUES (@a0, @a1, @a2)", p.Arg, p.Table, p.Sqls(0))
             Case Else
-                For Each s In p.Sqls
-                    count += RunSql(s, params, w)
-                    CheckView(s)
-                Next
+                Dim bodies = If(p.Verb = "UPDATE" AndAlso TableExists("__triggers"), Column("SELECT body FROM __triggers WHERE tbl = @a0", p.Table), New List(Of String))
+                If bodies.Count > 0 Then
+                    count = UpdateWithTriggers(p, params, w, bodies)
+                Else
+                    For Each s In p.Sqls
+                        count += RunSql(s, params, w)
+                        CheckView(s)
+                    Next
+                End If
         End Select
         w.Done(doneTok, If(p.Counted, &H11, 1), p.CurCmd, count)
     End Sub
+
+    ''' <summary>
+    ''' Runs an UPDATE and then, as SQL Server runs an AFTER UPDATE trigger once for the statement,
+    ''' each trigger block whose UPDATE(column) names a column of the SET list, with the rows before
+    ''' and after the update in the tables deleted and inserted. A failing block undoes the update.
+    ''' </summary>
+    Private Function UpdateWithTriggers(p As Plan, params As List(Of KeyValuePair(Of String, Object)), w As TdsWriter, bodies As List(Of String)) As Long
+        Dim cols = Column("SELECT name FROM pragma_table_info(@a0)", p.Table).Select(AddressOf Quote).ToList()
+        Dim rows = Function(prefix As String) String.Join(", ", cols.Select(Function(c) prefix & c))
+        Dim setCols = p.Arg.Split(","c), count As Long
+        Exec("SAVEPOINT triggers")
+        Try
+            For Each name In {"deleted", "inserted"}
+                Exec("DROP TABLE IF EXISTS temp." & name)
+                Exec("CREATE TEMP TABLE " & name & " AS SELECT * FROM main." & Quote(p.Table) & " WHERE 0")
+            Next
+            Exec("CREATE TEMP TRIGGER capture AFTER UPDATE ON main." & Quote(p.Table) & " BEGIN INSERT INTO deleted VALUES (" & rows("OLD.") &
+                 "); INSERT INTO inserted VALUES (" & rows("NEW.") & "); END")
+            Try
+                count = RunSql(p.Sqls(0), params, w)
+            Finally
+                Exec("DROP TRIGGER temp.capture")
+            End Try
+            For Each body In bodies
+                For Each block In TriggerBlocks(Scan(body)).Where(Function(b) b.Key.Any(Function(c) setCols.Contains(c, StringComparer.OrdinalIgnoreCase)))
+                    For Each st In block.Value
+                        For Each s In Translate(st).Sqls : RunSql(s, Nothing, w) : Next
+                    Next
+                Next
+            Next
+            Exec("DROP TABLE temp.deleted") : Exec("DROP TABLE temp.inserted")
+            Exec("RELEASE triggers")
+        Catch
+            Exec("ROLLBACK TO triggers") : Exec("RELEASE triggers")
+            Throw
+        End Try
+        Return count
+    End Function
 
     ''' <summary>SQL Server checks a view's columns when it is created, SQLite only when it is read.</summary>
     Private Sub CheckView(sql As String)

@@ -34,7 +34,7 @@ End Class
 
 ''' <summary>What to do for one statement.</summary>
 Public Class Plan
-    ''' <summary>sql, error, addcols, reindex, truncate.</summary>
+    ''' <summary>sql, error, addcols, default, trigger, reindex, truncate.</summary>
     Public Kind As String = "sql"
     Public Sqls As New List(Of String)
     Public Table As String, Arg As String
@@ -286,7 +286,8 @@ Public Module Translator
             If onAt < 0 OrElse onAt + 1 >= t.Count Then Return unsupported
             Return New Plan With {.Kind = "reindex", .Table = t(onAt + 1).Bare}
         End If
-        If w0 = "CREATE" AndAlso {"TRIGGER", "PROCEDURE", "PROC", "FUNCTION"}.Contains(w1) Then
+        If w0 = "CREATE" AndAlso w1 = "TRIGGER" Then Return CreateTrigger(t)
+        If w0 = "CREATE" AndAlso {"PROCEDURE", "PROC", "FUNCTION"}.Contains(w1) Then
             Return Fail(50000, "The SQL Server stand-in (SQLite) cannot create a T-SQL " & w1.ToLowerInvariant() & ".")
         End If
         If w0 = "CREATE" OrElse w0 = "ALTER" Then CleanDdl(t)
@@ -296,6 +297,7 @@ Public Module Translator
         p.CurCmd = If(w0 = "SELECT", &HC1, If(w0 = "INSERT", &HC3, If(w0 = "DELETE", &HC4, If(w0 = "UPDATE", &HC5, 0))))
         p.Counted = p.CurCmd <> 0
         If w0 = "DROP" Then p.Arg = w1.ToLowerInvariant() : p.Table = If(t.Count > 2, t.Last().Bare, "")
+        If w0 = "UPDATE" AndAlso t.Count > 1 Then p.Table = t(1).Bare : p.Arg = SetColumns(t)
         p.Sqls.Add(Join(t))
         Return p
     End Function
@@ -346,6 +348,14 @@ Public Module Translator
         Dim p As New Plan With {.Kind = "addcols", .Table = t(2).Bare, .Verb = "ALTER"}
         For Each it In SplitCommas(t, 4, t.Count - 1)
             If it(0).Is("COLUMN") Then it.RemoveAt(0)
+            Dim forAt = it.FindIndex(Function(x) x.Is("FOR"))
+            If it.Count > 4 AndAlso it(0).Is("CONSTRAINT") AndAlso it(2).Is("DEFAULT") AndAlso forAt = it.Count - 2 Then
+                ' SQLite cannot give an existing column a default: a trigger fills the column of a new row left NULL.
+                p.Kind = "default" : p.Arg = it(forAt + 1).Bare
+                p.Sqls.Add(String.Format("CREATE TRIGGER {0} AFTER INSERT ON {1} FOR EACH ROW WHEN NEW.{2} IS NULL BEGIN UPDATE {1} SET {2} = {3} WHERE rowid = NEW.rowid; END",
+                    it(1).Text, t(2).Text, it(forAt + 1).Text, Join(it.GetRange(3, forAt - 3))))
+                Return p
+            End If
             If IsTableConstraint(it) Then
                 Return New Plan With {.Kind = "error", .Table = p.Table, .ErrNo = 50000,
                     .ErrMsg = "The SQL Server stand-in (SQLite) cannot add a constraint to an existing table."}
@@ -358,5 +368,54 @@ Public Module Translator
             p.Arg &= it(0).Bare & ","
         Next
         Return p
+    End Function
+
+    ''' <summary>The columns an UPDATE's SET list assigns, comma-separated.</summary>
+    Private Function SetColumns(t As List(Of Tok)) As String
+        Dim at = t.FindIndex(Function(x) x.Is("SET")), upto = t.Count - 1, d = 0
+        If at < 0 Then Return ""
+        For k = at + 1 To t.Count - 1
+            If t(k).Is("(") Then d += 1
+            If t(k).Is(")") Then d -= 1
+            If d = 0 AndAlso t(k).Is("WHERE", "FROM") Then upto = k - 1 : Exit For
+        Next
+        Return String.Join(",", SplitCommas(t, at + 1, upto).Select(Function(a) a(Math.Max(a.FindIndex(Function(x) x.Is("=")) - 1, 0)).Bare))
+    End Function
+
+    ''' <summary>CREATE TRIGGER name ON table AFTER UPDATE AS body: kept by the session and run after each UPDATE of the table.</summary>
+    Private Function CreateTrigger(t As List(Of Tok)) As Plan
+        If t.Count < 9 OrElse Not t(3).Is("ON") OrElse Not t(5).Is("AFTER", "FOR") OrElse Not t(6).Is("UPDATE") OrElse Not t(7).Is("AS") OrElse
+           TriggerBlocks(t.GetRange(8, t.Count - 8)) Is Nothing Then
+            Return Fail(50000, "The SQL Server stand-in (SQLite) runs only AFTER UPDATE triggers made of IF UPDATE(column) BEGIN … END blocks of INSERT, UPDATE and DELETE statements without variables.")
+        End If
+        Dim p As New Plan With {.Kind = "trigger", .Verb = "CREATE", .Arg = t(2).Bare, .Table = t(4).Bare}
+        p.Sqls.Add(Join(t.GetRange(8, t.Count - 8)))
+        Return p
+    End Function
+
+    ''' <summary>
+    ''' A trigger body's IF UPDATE(col) [OR UPDATE(col) …] BEGIN … END blocks: the columns and the
+    ''' statements of each. Nothing when the body holds anything else (SET NOCOUNT ON aside).
+    ''' </summary>
+    Public Function TriggerBlocks(body As List(Of Tok)) As List(Of KeyValuePair(Of String(), List(Of List(Of Tok))))
+        Dim r As New List(Of KeyValuePair(Of String(), List(Of List(Of Tok)))), k = 0
+        While k < body.Count
+            If body(k).Is(";") Then k += 1 : Continue While
+            If k + 2 < body.Count AndAlso body(k).Is("SET") AndAlso body(k + 1).Is("NOCOUNT") Then k += 3 : Continue While
+            If Not body(k).Is("IF") Then Return Nothing
+            Dim cols As New List(Of String)
+            Do
+                k += 1
+                If k + 3 >= body.Count OrElse Not body(k).Is("UPDATE") OrElse Not body(k + 1).Is("(") OrElse Not body(k + 3).Is(")") Then Return Nothing
+                cols.Add(body(k + 2).Bare) : k += 4
+            Loop While k < body.Count AndAlso body(k).Is("OR")
+            Dim e = If(k < body.Count AndAlso body(k).Is("BEGIN"), body.FindIndex(k, Function(x) x.Is("END")), -1)
+            If e < 0 Then Return Nothing
+            Dim sts = SplitStatements(body.GetRange(k + 1, e - k - 1))
+            If sts.Any(Function(s) Not s(0).Is("INSERT", "UPDATE", "DELETE") OrElse s.Any(Function(x) x.Text.StartsWith("@"))) Then Return Nothing
+            r.Add(New KeyValuePair(Of String(), List(Of List(Of Tok)))(cols.ToArray(), sts))
+            k = e + 1
+        End While
+        Return r
     End Function
 End Module
