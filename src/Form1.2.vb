@@ -43,8 +43,15 @@ Partial Public Class Form1
         mySQL2 = ""
 
         ' This one connection object is used for every schema step down to the Close call below.
+        ' It uses the shared sqlcon of the start or of the last Test Connection; when it cannot
+        ' open, the failure is shown and nothing more is done.
         Dim zoconn As New connExecute(0)
-        zoconn.cmdConnection()
+        Try
+            zoconn.cmdConnection()
+        Catch ex As Exception
+            MessageBox.Show("Connect Fail", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End Try
 
         Try
 

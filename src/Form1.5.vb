@@ -46,8 +46,13 @@ Partial Public Class Form1
         objCommand = objConnection.CreateCommand
 
         ' The registry values are already written here, so if the connection fails to open they
-        ' stay saved.
-        If objConnection.State = ConnectionState.Closed Then objConnection.Open()
+        ' stay saved, and the failure is shown.
+        Try
+            If objConnection.State = ConnectionState.Closed Then objConnection.Open()
+        Catch ex As Exception
+            MessageBox.Show("Connect (HR) Fail", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End Try
         ' A rerun against an existing table fails at CREATE with 2714, which is passed over, and the
         ' two default constraints are not added again. Any other error is shown and ends the save.
         Try

@@ -27,6 +27,11 @@ Public Class AttendanceTabTests
         Dim session As Ui = Ui.Run(
             Sub(s)
                 StandIn.ClearRegistry()
+                Dim main As Form = s.Open()
+                StandIn.Fill(main, "zkServer", StandIn.Server, "zkDatabase", "Setup", "zkUser", StandIn.User, "zkPWD", "wrong")
+                Ui.Click(main, "Button3")
+                Ui.Click(main, "Button1")
+                main.Close()
                 StandIn.SaveAttendance(s, "Setup", "/srv/photo")
                 For Each view As String In {"V_CommandToManchine", "V_RealTimeMonitor", "V_CommandToManchinePlus"}
                     Assert.Equal(0L, Convert.ToInt64(StandIn.Scalar("Setup", "select count(*) from " & view)))
@@ -38,6 +43,7 @@ Public Class AttendanceTabTests
             End Sub)
         Assert.Equal(2, session.Boxes.Where(Function(b) b = Saved).Count())
         Assert.Equal(2, session.Boxes.Where(Function(b) b = "Success: Connection Success").Count())
+        Assert.Equal(2, session.Boxes.Where(Function(b) b = "Error: Connect Fail").Count())
         Dim key As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Tiger\Hikvision")
         Assert.Equal("Setup", key.GetValue("DatabaseName"))
         Dim stored As String = CStr(key.GetValue("Password"))
