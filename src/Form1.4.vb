@@ -300,7 +300,12 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
         Dim dt As New connExecute(0)
-        dt.cmdConnection()
+        Try
+            dt.cmdConnection()
+        Catch ex As Exception
+            MessageBox.Show("Connect Fail", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End Try
 
 
         Try

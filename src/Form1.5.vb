@@ -115,7 +115,12 @@ Partial Public Class Form1
         Catch ex As Exception
 
         End Try
-        mydata.GetDataset(ds, sqlStr, "ZFP_Person", False)
+        Try
+            mydata.GetDataset(ds, sqlStr, "ZFP_Person", False)
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End Try
 
         Dim cmd As New connExecute(0)
 
