@@ -55,6 +55,10 @@ Public Class Session
         Return Column("SELECT name FROM sqlite_master WHERE type IN ('table','view') AND name = @a0 COLLATE NOCASE", name).Count > 0
     End Function
 
+    Private Function Columns(table As String) As List(Of String)
+        Return Column("SELECT name FROM pragma_table_info(@a0)", table)
+    End Function
+
     Private Shared Function Quote(name As String) As String
         Return """" & name.Replace("""", """""") & """"
     End Function
@@ -97,7 +101,7 @@ Public Class Session
                 End If
             Case "addcols"
                 If Not TableExists(p.Table) Then Throw Missing(4902, p.Table)
-                Dim have = Column("SELECT name FROM pragma_table_info(@a0)", p.Table), adding = p.Arg.Split({","c}, StringSplitOptions.RemoveEmptyEntries)
+                Dim have = Columns(p.Table), adding = p.Arg.Split({","c}, StringSplitOptions.RemoveEmptyEntries)
                 For i = 0 To adding.Length - 1
                     Dim c = adding(i)
                     If have.Any(Function(x) x.Equals(c, StringComparison.OrdinalIgnoreCase)) OrElse
@@ -115,7 +119,7 @@ Public Class Session
                 End Try
             Case "default"
                 If Not TableExists(p.Table) Then Throw Missing(4902, p.Table)
-                If Not Column("SELECT name FROM pragma_table_info(@a0)", p.Table).Contains(p.Arg, StringComparer.OrdinalIgnoreCase) Then
+                If Not Columns(p.Table).Contains(p.Arg, StringComparer.OrdinalIgnoreCase) Then
                     Throw New SqlError(1752, "Column '" & p.Arg & "' in table '" & p.Table & "' is invalid for creating a default constraint.")
                 End If
                 RunSql(p.Sqls(0), Nothing, w)
@@ -146,13 +150,12 @@ Public Class Session
     ''' and after the update in the tables deleted and inserted. A failing block undoes the update.
     ''' </summary>
     Private Function UpdateWithTriggers(p As Plan, params As List(Of KeyValuePair(Of String, Object)), w As TdsWriter, bodies As List(Of String)) As Long
-        Dim cols = Column("SELECT name FROM pragma_table_info(@a0)", p.Table).Select(AddressOf Quote).ToList()
+        Dim cols = Columns(p.Table).Select(AddressOf Quote).ToList()
         Dim rows = Function(prefix As String) String.Join(", ", cols.Select(Function(c) prefix & c))
         Dim setCols = p.Arg.Split(","c), count As Long
         Exec("SAVEPOINT triggers")
         Try
             For Each name In {"deleted", "inserted"}
-                Exec("DROP TABLE IF EXISTS temp." & name)
                 Exec("CREATE TEMP TABLE " & name & " AS SELECT * FROM main." & Quote(p.Table) & " WHERE 0")
             Next
             Exec("CREATE TEMP TRIGGER capture AFTER UPDATE ON main." & Quote(p.Table) & " BEGIN INSERT INTO deleted VALUES (" & rows("OLD.") &
