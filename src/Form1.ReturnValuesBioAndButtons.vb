@@ -419,7 +419,7 @@ Partial Public Class Form1
             ' TabPage2 goes back in at position 1, the same index the Else branch removes. The two
             ' branches rely on the box alternating between checked and unchecked.
             Me.TabControl1.TabPages.Insert(1, Me.TabPage2)
-            LoadRegistyHR()
+            LoadRegistryHR()
         Else
             ' RemoveAt(1) removes whichever page is at index 1. That page is TabPage2 only because
             ' the checked branch put it there.

@@ -4,7 +4,7 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        adoConn = 1
+        TypeDatabase = 1
         Dim regkey As Microsoft.Win32.RegistryKey
         ' CreateSubKey opens the key if it exists and creates it otherwise. Writing under
         ' HKEY_LOCAL_MACHINE needs write access there, and the call throws if that access is
@@ -21,8 +21,8 @@ Partial Public Class Form1
         ' Only a non-empty password is encrypted and given the leading "#". An empty password is
         ' stored as an empty string with no prefix.
         If zPwdDB_tmp.Length > 0 Then
-            Dim pw As New MyCrypt
-            zPwdDB_tmp = pw.Encrypt(zPwdDB_tmp)
+            Dim crypt As New MyCrypt
+            zPwdDB_tmp = crypt.Encrypt(zPwdDB_tmp)
             zPwdDB_tmp = "#" + zPwdDB_tmp
         End If
 

@@ -25,8 +25,8 @@ Partial Public Class Form1
         ' Only a non-empty password is encrypted and prefixed with "#". An empty password is
         ' stored as an empty string.
         If pwd.Length > 0 Then
-            Dim my As New MyCrypt
-            pwd = my.Encrypt(pwd)
+            Dim crypt As New MyCrypt
+            pwd = crypt.Encrypt(pwd)
             pwd = "#" & pwd
         End If
 
@@ -106,8 +106,7 @@ Partial Public Class Form1
 #End Region
     Private Sub Button9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button9.Click
         Dim ds As New DataSet
-        Dim mydata As New Mydata(adoConn, "")
-        sqlStr = "select PersonID,PersonCardID from ZFP_Person"
+        Dim mydata As New Mydata(TypeDatabase, "")
         Try
             ' The first time through, the table does not exist yet, so Clear throws and the error
             ' is ignored.
@@ -116,7 +115,7 @@ Partial Public Class Form1
 
         End Try
         Try
-            mydata.GetDataset(ds, sqlStr, "ZFP_Person", False)
+            mydata.GetDataset(ds, "select PersonID,PersonCardID from ZFP_Person", "ZFP_Person", False)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
@@ -124,7 +123,7 @@ Partial Public Class Form1
 
         Dim cmd As New connExecute(0)
 
-        Dim datetimeNow As String
+        Dim createTimeText As String
         Dim failure As String = ""
         For Each itm As DataRow In ds.Tables("ZFP_Person").Rows
             Dim strFile As String
@@ -134,10 +133,10 @@ Partial Public Class Form1
                 Dim myinfo As New DirectoryInfo(strFile)
                 Dim createtime As Date = myinfo.CreationTime
                 ' Uses a 24-hour format, so a file created at 1:05 pm is stored as 13:05:00.
-                datetimeNow = createtime.ToString("yyyy-MM-dd HH:mm:ss", cien)
+                createTimeText = createtime.ToString("yyyy-MM-dd HH:mm:ss", cultureEnUS)
                 Try
                     ' Quotes are doubled, and Val turns a non-numeric PersonID into 0.
-                    cmd.sqlStr = "update ZFP_Person set BioPhotoPath='/pers/biophoto/" & Replace(itm("PersonCardID") & "", "'", "''") & ".jpg',CommitTimeBioPhoto='" & datetimeNow & "' where personid=" & Val(itm("PersonID") & "") & ""
+                    cmd.sqlStr = "update ZFP_Person set BioPhotoPath='/pers/biophoto/" & Replace(itm("PersonCardID") & "", "'", "''") & ".jpg',CommitTimeBioPhoto='" & createTimeText & "' where personid=" & Val(itm("PersonID") & "") & ""
                     cmd.cmdConnection()
                     cmd.ExecuteNonQuery()
                 Catch ex As Exception
@@ -149,8 +148,8 @@ Partial Public Class Form1
                     cmd.sqlStr = "update ZFP_Person set BioPhotoPath='' where personid=" & Val(itm("PersonID") & "") & ""
                     cmd.cmdConnection()
                     cmd.ExecuteNonQuery()
-                Catch exx As Exception
-                    failure = exx.Message
+                Catch ex As Exception
+                    failure = ex.Message
                 End Try
             End If
 

@@ -35,8 +35,8 @@ Partial Public Class Form1
     Friend WithEvents Button8 As System.Windows.Forms.Button
     Friend WithEvents Button9 As System.Windows.Forms.Button
 
-    Public adoConn As Byte
-    Function LoadRegistyZK() As Boolean
+    Public TypeDatabase As Byte
+    Function LoadRegistryZK() As Boolean
         Dim fail As Boolean = False
 
         Try
@@ -59,9 +59,9 @@ Partial Public Class Form1
             Try
                 ' Val returns a Double that is narrowed to Byte. A value outside 0 to 255 throws
                 ' and falls back to 2, for example "300" gives 2 and "3" gives 3.
-                adoConn = Val(reg.GetValue("TypeDatabase"))
+                TypeDatabase = Val(reg.GetValue("TypeDatabase"))
             Catch ex As Exception
-                adoConn = 2
+                TypeDatabase = 2
             End Try
 
             Try
@@ -90,7 +90,7 @@ Partial Public Class Form1
         Return fail
     End Function
 
-    Function LoadRegistyHR() As Boolean
+    Function LoadRegistryHR() As Boolean
         Dim fail As Boolean = False
 
         Try
@@ -165,7 +165,7 @@ Partial Public Class Form1
         Try
             ' The return value is ignored, and the text boxes get whatever shared values exist,
             ' even after a failed test.
-            LoadRegistyZK()
+            LoadRegistryZK()
             zkServer.Text = TSVName
             zkDatabase.Text = TDBName
             zkUser.Text = TUID
@@ -192,10 +192,10 @@ Partial Public Class Form1
                 reader.Close()
                 conDB.Close()
                 If ckDB.Checked = True Then
-                    ' The tab must be inserted before LoadRegistyHR, because that method selects
+                    ' The tab must be inserted before LoadRegistryHR, because that method selects
                     ' index 1 on failure.
                     TabControl1.TabPages.Insert(1, TabPage2)
-                    LoadRegistyHR()
+                    LoadRegistryHR()
                 End If
             Catch ex As Exception
                 If conDB IsNot Nothing Then conDB.Close()

@@ -8,8 +8,7 @@ Module ModulClass
     Public TIP As String
     Public sqlcon As String
     Public sqlconHR As String
-    Public sqlStr As String
     Public Ck_TigerDB As Boolean
     ' Dates written into SQL text use the Gregorian calendar, even on a Thai-culture machine.
-    Public cien As New CultureInfo("en-US")
+    Public cultureEnUS As New CultureInfo("en-US")
 End Module
