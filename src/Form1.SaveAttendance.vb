@@ -37,10 +37,7 @@ Partial Public Class Form1
 
         '------------------------------------------------------------------------------------------------
         '20161220
-        Dim mySQL, mySQL2 As String
-        Dim mtmp_adocommand As String
-        mySQL = ""
-        mySQL2 = ""
+        Dim existingUserName As String
 
         ' This one connection object is used for every schema step down to the Close call below.
         ' It uses the shared sqlcon of the start or of the last Test Connection; when it cannot
@@ -247,15 +244,13 @@ Partial Public Class Form1
 
         ' The query has no WHERE, so any row at all in ZFM_User counts as existing. The default
         ' account below is added only while the table is empty.
-        mySQL = " SELECT UserName From ZFM_User "
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT UserName From ZFM_User "
         zoconn.cmdTxt()
-        mtmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingUserName = zoconn.ExecuteScalar("", Nothing)
 
         ' If the table has no rows, the scalar is Nothing, and Nothing compares equal to "" here.
         ' The password comes from the DefaultAdminPassword setting of the program's .config file.
-        If mtmp_adocommand = "" Then
+        If existingUserName = "" Then
             zoconn.sqlStr = "INSERT INTO  [ZFM_User] ([UserName],[PWD],[IsTiger]) values('admin',?,0)"
             zoconn.cmdTxt()
             zoconn.sqlParameter_Value("@PWD", "NV", My.Settings.DefaultAdminPassword)
@@ -302,236 +297,168 @@ Partial Public Class Form1
 
         End Try
 
-        Dim REC_tmp_adocommand As String
+        Dim existingExportID As String
 
         ' Each export row is checked on its own by ExportID. A database that is missing some rows
         ' gets only those rows, and rows that already exist are left unchanged. ExportID runs from
         ' 0 to 16, and order_ equals ExportID in every seed.
-        mySQL = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 0 "
-
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 0 "
         zoconn.cmdTxt()
         ' A missing row makes this comparison true, because VB string comparison treats Nothing as
         ' equal to "".
-        REC_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingExportID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC_tmp_adocommand = "" Then
-            mySQL2 = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(0,'ปี พ.ศ./ค.ศ.','US',0,0,1) "
-            zoconn.sqlStr = mySQL2
+        If existingExportID = "" Then
+            zoconn.sqlStr = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(0,'ปี พ.ศ./ค.ศ.','US',0,0,1) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         End If
 
-        mySQL = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 1 "
-
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 1 "
         zoconn.cmdTxt()
-        REC_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingExportID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC_tmp_adocommand = "" Then
+        If existingExportID = "" Then
             ' ShowText is a bit column, and SQL Server converts any nonzero number to 1. The -1
             ' passed here is therefore stored as 1, and the 0 used for rows 0, 14, 15 and 16 is
             ' stored as 0.
-            mySQL2 = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(1,'วันที่/Date','dd/MM/yyyy',1,-1,1) "
-            zoconn.sqlStr = mySQL2
+            zoconn.sqlStr = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(1,'วันที่/Date','dd/MM/yyyy',1,-1,1) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         End If
-        mySQL = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 2 "
-
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 2 "
         zoconn.cmdTxt()
-        REC_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingExportID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC_tmp_adocommand = "" Then
-            mySQL2 = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(2,'เวลา/Time','HH:mm',2,-1,1) "
-            zoconn.sqlStr = mySQL2
+        If existingExportID = "" Then
+            zoconn.sqlStr = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(2,'เวลา/Time','HH:mm',2,-1,1) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         End If
-        mySQL = " SELECT ExportID From ZFP_ExportFormat  Where ExportID = 3 "
-
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT ExportID From ZFP_ExportFormat  Where ExportID = 3 "
         zoconn.cmdTxt()
-        REC_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingExportID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC_tmp_adocommand = "" Then
-            mySQL2 = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(3,'รหัสเครื่อง/MachCode','00',3,-1,1) "
-            zoconn.sqlStr = mySQL2
+        If existingExportID = "" Then
+            zoconn.sqlStr = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(3,'รหัสเครื่อง/MachCode','00',3,-1,1) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         End If
-        mySQL = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 4 "
-
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 4 "
         zoconn.cmdTxt()
-        REC_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingExportID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC_tmp_adocommand = "" Then
-            mySQL2 = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(4,'รหัสบัตรรูด/PersonCardID','00000',4,-1,1) "
-            zoconn.sqlStr = mySQL2
+        If existingExportID = "" Then
+            zoconn.sqlStr = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(4,'รหัสบัตรรูด/PersonCardID','00000',4,-1,1) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         End If
-        mySQL = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 5 "
-
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 5 "
         zoconn.cmdTxt()
-        REC_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingExportID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC_tmp_adocommand = "" Then
-            mySQL2 = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(5,'ชื่อ/Name','10',5,-1,1) "
-            zoconn.sqlStr = mySQL2
+        If existingExportID = "" Then
+            zoconn.sqlStr = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(5,'ชื่อ/Name','10',5,-1,1) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         End If
-        mySQL = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 6 "
-
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 6 "
         zoconn.cmdTxt()
-        REC_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingExportID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC_tmp_adocommand = "" Then
-            mySQL2 = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(6,'นามสกุล/Surname','10',6,-1,1) "
-            zoconn.sqlStr = mySQL2
+        If existingExportID = "" Then
+            zoconn.sqlStr = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(6,'นามสกุล/Surname','10',6,-1,1) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         End If
-        mySQL = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 7 "
-
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 7 "
         zoconn.cmdTxt()
-        REC_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingExportID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC_tmp_adocommand = "" Then
-            mySQL2 = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(7,'รหัสพนักงาน/PersonCode','10',7,-1,1) "
-            zoconn.sqlStr = mySQL2
+        If existingExportID = "" Then
+            zoconn.sqlStr = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(7,'รหัสพนักงาน/PersonCode','10',7,-1,1) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         End If
-        mySQL = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 8 "
-
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 8 "
         zoconn.cmdTxt()
-        REC_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingExportID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC_tmp_adocommand = "" Then
-            mySQL2 = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(8,'ฝ่าย/Section','20',8,-1,1) "
-            zoconn.sqlStr = mySQL2
+        If existingExportID = "" Then
+            zoconn.sqlStr = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(8,'ฝ่าย/Section','20',8,-1,1) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         End If
-        mySQL = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 9 "
-
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 9 "
         zoconn.cmdTxt()
-        REC_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingExportID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC_tmp_adocommand = "" Then
-            mySQL2 = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(9,'แผนก/Department','20',9,-1,1) "
-            zoconn.sqlStr = mySQL2
+        If existingExportID = "" Then
+            zoconn.sqlStr = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(9,'แผนก/Department','20',9,-1,1) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         End If
-        mySQL = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 10 "
-
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 10 "
         zoconn.cmdTxt()
-        REC_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingExportID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC_tmp_adocommand = "" Then
-            mySQL2 = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(10,'ชื่อเครื่อง','20',10,-1,1) "
-            zoconn.sqlStr = mySQL2
+        If existingExportID = "" Then
+            zoconn.sqlStr = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(10,'ชื่อเครื่อง','20',10,-1,1) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         End If
-        mySQL = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 11 "
-
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 11 "
         zoconn.cmdTxt()
-        REC_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingExportID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC_tmp_adocommand = "" Then
-            mySQL2 = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(11,'โซน','20',11,-1,1) "
-            zoconn.sqlStr = mySQL2
+        If existingExportID = "" Then
+            zoconn.sqlStr = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(11,'โซน','20',11,-1,1) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         End If
-        mySQL = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 12 "
-
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 12 "
         zoconn.cmdTxt()
-        REC_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingExportID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC_tmp_adocommand = "" Then
-            mySQL2 = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(12,'In/Out','1',12,-1,1) "
-            zoconn.sqlStr = mySQL2
+        If existingExportID = "" Then
+            zoconn.sqlStr = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(12,'In/Out','1',12,-1,1) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         End If
-        mySQL = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 13 "
-
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 13 "
         zoconn.cmdTxt()
-        REC_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingExportID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC_tmp_adocommand = "" Then
-            mySQL2 = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(13,'Serial number','13',13,-1,1) "
-            zoconn.sqlStr = mySQL2
+        If existingExportID = "" Then
+            zoconn.sqlStr = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(13,'Serial number','13',13,-1,1) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         End If
-        mySQL = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 14 "
-
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 14 "
         zoconn.cmdTxt()
-        REC_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingExportID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC_tmp_adocommand = "" Then
-            mySQL2 = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(14,'WorkCode','9',14,0,1) "
-            zoconn.sqlStr = mySQL2
+        If existingExportID = "" Then
+            zoconn.sqlStr = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(14,'WorkCode','9',14,0,1) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         End If
-        mySQL = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 15 "
-
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 15 "
         zoconn.cmdTxt()
-        REC_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingExportID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC_tmp_adocommand = "" Then
-            mySQL2 = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(15,'รูปแบบสแกน/VerifyMode','8',15,0,1) "
-            zoconn.sqlStr = mySQL2
+        If existingExportID = "" Then
+            zoconn.sqlStr = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(15,'รูปแบบสแกน/VerifyMode','8',15,0,1) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         End If
-        mySQL = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 16 "
-
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT ExportID From  ZFP_ExportFormat  Where ExportID = 16 "
         zoconn.cmdTxt()
-        REC_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingExportID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC_tmp_adocommand = "" Then
+        If existingExportID = "" Then
             ' This is the only export row seeded with spec_ = 0. Rows 0 to 15 use 1.
-            mySQL2 = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(16,'อุณหภูมิ/Temperature','4',16,0,0) "
-            zoconn.sqlStr = mySQL2
+            zoconn.sqlStr = " insert into [ZFP_ExportFormat](ExportID,Column_Name,FormatText,order_,ShowText,spec_) values(16,'อุณหภูมิ/Temperature','4',16,0,0) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         End If
@@ -647,13 +574,11 @@ Partial Public Class Form1
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
 
-            mySQL2 = " insert into [ZFM_tblLabel](ID,tblLabelT,tblLabelE) values(1,'ฝ่าย','Section') "
-            zoconn.sqlStr = mySQL2
+            zoconn.sqlStr = " insert into [ZFM_tblLabel](ID,tblLabelT,tblLabelE) values(1,'ฝ่าย','Section') "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
 
-            mySQL2 = " insert into [ZFM_tblLabel](ID,tblLabelT,tblLabelE) values(2,'แผนก','Department') "
-            zoconn.sqlStr = mySQL2
+            zoconn.sqlStr = " insert into [ZFM_tblLabel](ID,tblLabelT,tblLabelE) values(2,'แผนก','Department') "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         Catch ex As Exception
@@ -675,8 +600,7 @@ Partial Public Class Form1
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
 
-            mySQL2 = " insert into [ZFM_Case](Tcase) values(1) "
-            zoconn.sqlStr = mySQL2
+            zoconn.sqlStr = " insert into [ZFM_Case](Tcase) values(1) "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
 
@@ -1239,8 +1163,7 @@ Partial Public Class Form1
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
 
-            mySQL2 = "update [ZFM_Machine] set inbio=0 "
-            zoconn.sqlStr = mySQL2
+            zoconn.sqlStr = "update [ZFM_Machine] set inbio=0 "
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
 
@@ -1276,22 +1199,20 @@ Partial Public Class Form1
         End Try
 
         '------------------------------------------------
-        Dim REC2_tmp_adocommand As String
+        Dim existingTimeZoneID As String
         ' This one value is used as the first-slot end time for all seven days in the update
         ' below.
-        Dim tmp_sundayend1 As String
+        Dim dayEnd1 As String
 
-        tmp_sundayend1 = "24:00"
+        dayEnd1 = "24:00"
         ' After table creation, row 1 is checked again. If it was deleted it is inserted again,
         ' otherwise its end times are reset. Row 2 has no matching branch below, so once it exists
         ' it is never rewritten.
-        mySQL = " SELECT TimeZoneID From ZFM_TimeZone  Where TimeZoneID = 1 "
-        '--- execute sqlcommand
-        zoconn.sqlStr = mySQL
+        zoconn.sqlStr = " SELECT TimeZoneID From ZFM_TimeZone  Where TimeZoneID = 1 "
         zoconn.cmdTxt()
-        REC2_tmp_adocommand = zoconn.ExecuteScalar("", Nothing)
+        existingTimeZoneID = zoconn.ExecuteScalar("", Nothing)
 
-        If REC2_tmp_adocommand = "" Then
+        If existingTimeZoneID = "" Then
             Try
                 ' This is the same row 1 as the seed above. It is reached only when the SELECT
                 ' found no row 1.
@@ -1306,17 +1227,17 @@ Partial Public Class Form1
             Try
                 ' Row 1 already exists, so its first-slot end times are rewritten on every run.
                 ' The ten values are added in the same order as the ten columns in the SET list.
-                ' The seven day ends get tmp_sundayend1 ("24:00") and the three holiday-type ends
+                ' The seven day ends get dayEnd1 ("24:00") and the three holiday-type ends
                 ' get "00:00". Keep the calls in that order when editing the list.
                 zoconn.sqlStr = "update ZFM_TimeZone set sunday_end1=?,monday_end1=?,tuesday_end1=?,wednesday_end1=?,thursday_end1=?,friday_end1=?,saturday_end1=?,holidaytype1_end1=?,holidaytype2_end1=?,holidaytype3_end1=? where TimeZoneID = 1"
                 zoconn.cmdTxt()
-                zoconn.sqlParameter_Value("@p1", "NV", tmp_sundayend1)
-                zoconn.sqlParameter_Value("@p2", "NV", tmp_sundayend1)
-                zoconn.sqlParameter_Value("@p3", "NV", tmp_sundayend1)
-                zoconn.sqlParameter_Value("@p4", "NV", tmp_sundayend1)
-                zoconn.sqlParameter_Value("@p5", "NV", tmp_sundayend1)
-                zoconn.sqlParameter_Value("@p6", "NV", tmp_sundayend1)
-                zoconn.sqlParameter_Value("@p7", "NV", tmp_sundayend1)
+                zoconn.sqlParameter_Value("@p1", "NV", dayEnd1)
+                zoconn.sqlParameter_Value("@p2", "NV", dayEnd1)
+                zoconn.sqlParameter_Value("@p3", "NV", dayEnd1)
+                zoconn.sqlParameter_Value("@p4", "NV", dayEnd1)
+                zoconn.sqlParameter_Value("@p5", "NV", dayEnd1)
+                zoconn.sqlParameter_Value("@p6", "NV", dayEnd1)
+                zoconn.sqlParameter_Value("@p7", "NV", dayEnd1)
                 zoconn.sqlParameter_Value("@p8", "NV", "00:00")
                 zoconn.sqlParameter_Value("@p9", "NV", "00:00")
                 zoconn.sqlParameter_Value("@p10", "NV", "00:00")
@@ -1677,8 +1598,7 @@ Partial Public Class Form1
 
         End Try
         Try
-            mySQL2 = "alter table ZFP_CommanManchine add [Remark_] nvarchar(250) NULL"
-            zoconn.sqlStr = mySQL2
+            zoconn.sqlStr = "alter table ZFP_CommanManchine add [Remark_] nvarchar(250) NULL"
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         Catch ex As Exception
@@ -1700,8 +1620,7 @@ Partial Public Class Form1
         End Try
 
         Try
-            mySQL2 = "alter table ZFM_Machine add [IPAddress2] nvarchar(20) NULL"
-            zoconn.sqlStr = mySQL2
+            zoconn.sqlStr = "alter table ZFM_Machine add [IPAddress2] nvarchar(20) NULL"
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         Catch ex As Exception
@@ -1709,8 +1628,7 @@ Partial Public Class Form1
         End Try
         '------------------------
         Try
-            mySQL2 = "alter table ZFM_ConfigServer add [Path_WebBioPhoto] nvarchar(1000) NULL"
-            zoconn.sqlStr = mySQL2
+            zoconn.sqlStr = "alter table ZFM_ConfigServer add [Path_WebBioPhoto] nvarchar(1000) NULL"
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         Catch ex As Exception
@@ -1720,13 +1638,11 @@ Partial Public Class Form1
             ' The update to 0 runs only on the run that adds both columns. After that it is
             ' skipped, and machines inserted later get NULL in chkCard and chkFinger unless the
             ' insert sets them.
-            mySQL2 = "Alter table ZFM_Machine add chkCard bit, chkFinger bit"
-            zoconn.sqlStr = mySQL2
+            zoconn.sqlStr = "Alter table ZFM_Machine add chkCard bit, chkFinger bit"
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
 
-            mySQL2 = "update ZFM_Machine set chkCard=0 , chkFinger=0"
-            zoconn.sqlStr = mySQL2
+            zoconn.sqlStr = "update ZFM_Machine set chkCard=0 , chkFinger=0"
             zoconn.cmdTxt()
             zoconn.ExecuteNonQuery()
         Catch ex As Exception
