@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Data.SqlClient
-Imports Microsoft.Win32
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
